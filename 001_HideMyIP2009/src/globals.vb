@@ -676,3 +676,9 @@ Public Class ProxyServer
     End Sub
 
 End Class
+
+Public Module globals
+
+    Public myAPI As New AppAPI
+
+End Module
