@@ -531,6 +531,7 @@ Public Class ProxyServer
 
             Dim tr As New System.IO.StreamReader(wr.GetResponseStream())
             response = tr.ReadToEnd()
+            wr.Close()
 
             m = myReg.Match(response)
 
@@ -603,6 +604,7 @@ Public Class ProxyServer
 
             Dim tr As New System.IO.StreamReader(wr.GetResponseStream())
             response = tr.ReadToEnd()
+            wr.Close()
 
             m = myReg.Match(response)
 
@@ -656,6 +658,7 @@ Public Class ProxyServer
 
             Dim tr As New System.IO.StreamReader(wr.GetResponseStream())
             response = tr.ReadToEnd()
+            wr.Close()
 
             Dim MyReg As Regex = New Regex("IP: +(.*?)$", RegexOptions.Multiline)
             m = MyReg.Match(response)
