@@ -42,8 +42,12 @@ Public Class IPListTests
 
     End Sub
 
+End Class
+
+Public Class PremiumProgramTests
+
     <Fact>
-    Public Sub PremiumProgramShowsItsTextInAListAndStartsDisabled()
+    Public Sub ShowsItsTextInAListAndStartsDisabled()
 
         Dim program As New PremiumProgram("fx", "Firefox", "firefox.exe")
         Dim box As New ListBox
