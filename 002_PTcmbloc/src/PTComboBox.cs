@@ -52,11 +52,13 @@ namespace PTcmbloc
         {
             e.DrawBackground();
             e.DrawFocusRectangle();
+            var brush = new SolidBrush(e.ForeColor);
             //if i'm at the top combobx, my index is -1.
             if (e.Index < 0)
             {
                 //if im at the top combobx, display my current item string.
-                e.Graphics.DrawString(Text, e.Font, new SolidBrush(e.ForeColor), e.Bounds.Left, e.Bounds.Top);
+                e.Graphics.DrawString(Text, e.Font, brush, e.Bounds.Left, e.Bounds.Top);
+                brush.Dispose();
                 base.OnDrawItem(e);
                 return;
             }
@@ -73,31 +75,34 @@ namespace PTcmbloc
                     // flag; subregion rows are drawn without one.
                     if ((e.State & DrawItemState.ComboBoxEdit) != DrawItemState.ComboBoxEdit & (cmbi.Code.Length != 2))
                     {
+                        flag.Dispose();
                         flag = null; //Not Draw Image
                     }                    
                     if (flag != null)
                     {
                         e.Graphics.DrawImage(flag, e.Bounds.Left + 1, e.Bounds.Top + _topmargin);
+                        flag.Dispose();
                     }
                 }
                 // Countries and the closed box's edit area share the same text offset; everything
                 // else falls to the indented branch.
                 if (cmbi.Code.Length == 2 | (e.State & DrawItemState.ComboBoxEdit) == DrawItemState.ComboBoxEdit)
                 {
-                    e.Graphics.DrawString(cmbi.DisplayName, Font, new SolidBrush(e.ForeColor), e.Bounds.Left + _imagenWidth, e.Bounds.Top);
+                    e.Graphics.DrawString(cmbi.DisplayName, Font, brush, e.Bounds.Left + _imagenWidth, e.Bounds.Top);
                 }
                 else
                 {
                     // Subregion rows in the open list are shifted right by the fixed indent so
                     // they read as children of the country above.
-                    e.Graphics.DrawString(cmbi.DisplayName, Font, new SolidBrush(e.ForeColor), e.Bounds.Left + (_imagenWidth + _indentFixedpixel), e.Bounds.Top);
+                    e.Graphics.DrawString(cmbi.DisplayName, Font, brush, e.Bounds.Left + (_imagenWidth + _indentFixedpixel), e.Bounds.Top);
                 }
             }
             else
             {
-                e.Graphics.DrawString(Items[e.Index].ToString(), e.Font, new SolidBrush(e.ForeColor), e.Bounds.Left + _imagenWidth, e.Bounds.Top);
+                e.Graphics.DrawString(Items[e.Index].ToString(), e.Font, brush, e.Bounds.Left + _imagenWidth, e.Bounds.Top);
             }
 
+            brush.Dispose();
             base.OnDrawItem(e);
         }
 

@@ -71,6 +71,10 @@ namespace PTcmbloc
             {
                 throw new ApplicationException(string.Format("Error reading country resource file: {0}", e.Message));
             }
+            finally
+            {
+                tr.Dispose();
+            }
         }
 
         internal static int GetCountryIndex(ComboBox.ObjectCollection cbitems, String countrycode)
