@@ -44,19 +44,19 @@ Public Class IPList
         Dim listed As String
         ' Stays Nothing until the first value arrives, so an empty list returns Nothing rather
         ' than an empty array.
-        Dim danger As String()
+        Dim ips As String()
 
         For Each listed In m_list.Values
 
-            ReDim Preserve danger(objcount)
+            ReDim Preserve ips(objcount)
 
-            danger(objcount) = listed
+            ips(objcount) = listed
 
             objcount += 1
 
         Next
 
-        Return danger
+        Return ips
 
     End Function
 
@@ -132,19 +132,19 @@ Public Class IPList
 
         Dim objcount As Integer = 0
         Dim listed As String
-        Dim preparetobust(0) As String
+        Dim ips(0) As String
 
         For Each listed In m_list.Values
 
-            ReDim Preserve preparetobust(objcount + 1)
+            ReDim Preserve ips(objcount + 1)
 
-            preparetobust(objcount) = listed
+            ips(objcount) = listed
 
             objcount += 1
 
         Next
 
-        Return String.Join(";", preparetobust)
+        Return String.Join(";", ips)
 
     End Function
 
