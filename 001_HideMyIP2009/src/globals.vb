@@ -170,7 +170,7 @@ Public Class LocationList
         Dim t As String() = data.Split("|")
 
         'Reset the lists to prepare for the changes adding a fresh list of data entries based upon the response.
-        Dim holdingarray As New System.Collections.Hashtable
+        Dim sublocationsByCountry As New System.Collections.Hashtable
         Dim references As Hashtable
         Dim subReferences As Hashtable
         Dim tempc As String
@@ -186,7 +186,7 @@ Public Class LocationList
         m_subloc.Clear()
 
         Dim D As ArrayList
-        Dim temporary As ArrayList
+        Dim sublocations As ArrayList
         Dim c As Country
 
         For Each tempc In t
@@ -198,11 +198,11 @@ Public Class LocationList
             If m_country.ContainsKey(parts(0).ToLower) = True Then
 
                 'Then add the sublocation descriptor/code combo to the ArrayList containing those combos already.
-                temporary = CType(holdingarray(parts(0).ToLower), ArrayList)
+                sublocations = CType(sublocationsByCountry(parts(0).ToLower), ArrayList)
 
-                ' AddCountry added this code on the country's first entry, so holdingarray already
-                ' holds its list here.
-                temporary.Add(New SubLocation(parts(0).ToLower & "." & parts(1).ToLower, parts(2)))
+                ' AddCountry added this code on the country's first entry, so sublocationsByCountry
+                ' already holds its list here.
+                sublocations.Add(New SubLocation(parts(0).ToLower & "." & parts(1).ToLower, parts(2)))
 
                 'Otherwise, we need to add both the country AND the sublocation to the hashtable of countries and the one containing the sublocations.
             Else
@@ -214,23 +214,19 @@ Public Class LocationList
 
                 D.Add(New SubLocation(parts(0).ToLower & "." & parts(1).ToLower, parts(2)))
 
-                holdingarray.Add(parts(0).ToLower, D)
+                sublocationsByCountry.Add(parts(0).ToLower, D)
 
             End If
         Next
 
-        Dim z As Object()
-
-        For Each temporary In holdingarray.Values
+        For Each sublocations In sublocationsByCountry.Values
 
             ' A country with only one sublocation gets none in m_subloc, though the country itself
             ' stays listed. For "us;ny;New York|us;ca;California|de;be;Berlin", us.ny and us.ca
             ' are added and de.be is dropped.
-            If temporary.Count > 1 Then
+            If sublocations.Count > 1 Then
 
-                z = temporary.ToArray()
-
-                For Each sl In z
+                For Each sl In sublocations
 
                     m_subloc.Add(sl.CountryCode, sl)
 
@@ -472,8 +468,7 @@ Public Class ProxyServer
 
         Get
 
-            ' True for any Type whose underlying value is above zero.
-            Return m_type > 0
+            Return m_type > AppAPI.ProxyType.Normal
 
         End Get
 
