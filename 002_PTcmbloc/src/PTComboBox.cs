@@ -38,10 +38,10 @@ namespace PTcmbloc
             _imagenWidth = Resources.xx.Width + 2;
             // A quarter of the spare height centres the flag roughly; e.g. a 21 px box and 11 px
             // image give a 2 px top margin.
-            var hitops = this.Bounds.Height - Resources.xx.Height;
-            if (hitops > 1)
+            var spareHeight = this.Bounds.Height - Resources.xx.Height;
+            if (spareHeight > 1)
             {
-                _topmargin = hitops / 4;
+                _topmargin = spareHeight / 4;
             }
             //add default value
             PTAdd("**");
@@ -127,23 +127,23 @@ namespace PTcmbloc
                 throw new ApplicationException("Invalid length contry code");
             }
 
-            var countryfilter = string.Empty;
+            var countryName = string.Empty;
             try
             {
                 var regionInfo = new System.Globalization.RegionInfo(countrycode);
-                countryfilter = regionInfo.DisplayName;
-                var cti = PTHelper.CreatePTComboItem(countryfilter, "flag_" + countrycode, countrycode);
+                countryName = regionInfo.DisplayName;
+                var cti = PTHelper.CreatePTComboItem(countryName, "flag_" + countrycode, countrycode);
                 Items.Add(cti);
             }
             catch (Exception)
             {
                 // RegionInfo throws for codes it does not know; those fall back to the embedded
                 // list, keyed in upper case.
-                if (!_missingCountriesDic.TryGetValue(countrycode.ToUpperInvariant(), out countryfilter))
+                if (!_missingCountriesDic.TryGetValue(countrycode.ToUpperInvariant(), out countryName))
                 {
                     throw new ApplicationException("Country code not Found");
                 }
-                var cti = PTHelper.CreatePTComboItem(countryfilter, "flag_" + countrycode, countrycode);
+                var cti = PTHelper.CreatePTComboItem(countryName, "flag_" + countrycode, countrycode);
                 Items.Add(cti);                
             }                        
         }

@@ -30,11 +30,11 @@ namespace PTcmbloc
         /// </summary>
         internal static IPTComboItem CreatePTComboItem(String displayname, String imagename, String code)
         {
-            IPTComboItem pTComboItem = PTComboItem.Create();
-            pTComboItem.DisplayName = displayname;
-            pTComboItem.ImageName = imagename;
-            pTComboItem.Code = code;
-            return pTComboItem;
+            IPTComboItem item = PTComboItem.Create();
+            item.DisplayName = displayname;
+            item.ImageName = imagename;
+            item.Code = code;
+            return item;
         }
 
         /// <summary>

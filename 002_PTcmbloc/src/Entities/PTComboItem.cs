@@ -17,8 +17,7 @@ namespace PTcmbloc.Entities
 
         public static IPTComboItem Create()
         {
-            IPTComboItem item = new PTComboItem();
-            return item;
+            return new PTComboItem();
         }
 
         /// <summary>
